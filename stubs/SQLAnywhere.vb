@@ -1,0 +1,234 @@
+' A stand-in for the SQL Anywhere ADO.NET provider (iAnywhere.Data.SQLAnywhere), not the provider itself.
+' No registry serves that provider and no SQL Anywhere server can be had here, so it holds only the members
+' that Universal4's Database calls. A connection keeps its connection string, but Open always fails; commands,
+' adapters and parameters keep what is set on them until they would need the server.
+
+Public Enum SADbType
+    VarChar
+    NVarChar
+    [Integer]
+    [Double]
+    DateTime
+    Bit
+End Enum
+
+Public Class SAConnection
+    Implements IDbConnection
+
+    Private _State As ConnectionState = ConnectionState.Closed
+
+    Public Sub New(ByVal ConnectionString As String)
+        Me.ConnectionString = ConnectionString
+    End Sub
+
+    Public Property ConnectionString As String Implements IDbConnection.ConnectionString
+
+    Public ReadOnly Property ConnectionTimeout As Integer Implements IDbConnection.ConnectionTimeout
+        Get
+            Return 15
+        End Get
+    End Property
+
+    Public ReadOnly Property Database As String Implements IDbConnection.Database
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property State As ConnectionState Implements IDbConnection.State
+        Get
+            Return _State
+        End Get
+    End Property
+
+    Public Sub Open() Implements IDbConnection.Open
+        Throw New InvalidOperationException("No SQL Anywhere server is reachable here (" & ConnectionString & ")")
+    End Sub
+
+    Public Sub Close() Implements IDbConnection.Close
+        _State = ConnectionState.Closed
+    End Sub
+
+    Public Function GetSchema(ByVal CollectionName As String, ByVal Restrictions As String()) As DataTable
+        If _State <> ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
+        Throw New NotSupportedException(CollectionName)
+    End Function
+
+    Public Function BeginTransaction() As IDbTransaction Implements IDbConnection.BeginTransaction
+        Return BeginTransaction(IsolationLevel.Unspecified)
+    End Function
+
+    Public Function BeginTransaction(ByVal Level As IsolationLevel) As IDbTransaction Implements IDbConnection.BeginTransaction
+        Throw New InvalidOperationException("The connection is not open.")
+    End Function
+
+    Public Sub ChangeDatabase(ByVal DatabaseName As String) Implements IDbConnection.ChangeDatabase
+        Throw New InvalidOperationException("The connection is not open.")
+    End Sub
+
+    Public Function CreateCommand() As IDbCommand Implements IDbConnection.CreateCommand
+        Return New SACommand With {.Connection = Me}
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Close()
+    End Sub
+End Class
+
+Public Class SAParameterCollection
+    Inherits ArrayList
+    Implements IDataParameterCollection
+
+    Default Public Overloads Property Item(ByVal ParameterName As String) As Object Implements IDataParameterCollection.Item
+        Get
+            Return Me(IndexOf(ParameterName))
+        End Get
+        Set(ByVal value As Object)
+            Me(IndexOf(ParameterName)) = value
+        End Set
+    End Property
+
+    Public Overloads Function Contains(ByVal ParameterName As String) As Boolean Implements IDataParameterCollection.Contains
+        Return IndexOf(ParameterName) >= 0
+    End Function
+
+    Public Overloads Function IndexOf(ByVal ParameterName As String) As Integer Implements IDataParameterCollection.IndexOf
+        For i As Integer = 0 To Count - 1
+            If CType(Me(i), IDataParameter).ParameterName = ParameterName Then Return i
+        Next
+        Return -1
+    End Function
+
+    Public Overloads Sub RemoveAt(ByVal ParameterName As String) Implements IDataParameterCollection.RemoveAt
+        RemoveAt(IndexOf(ParameterName))
+    End Sub
+End Class
+
+Public Class SACommand
+    Implements IDbCommand
+
+    Public Property CommandText As String Implements IDbCommand.CommandText
+    Public Property CommandTimeout As Integer = 30 Implements IDbCommand.CommandTimeout
+    Public Property CommandType As CommandType = CommandType.Text Implements IDbCommand.CommandType
+    Public Property Connection As IDbConnection Implements IDbCommand.Connection
+    Public Property Transaction As IDbTransaction Implements IDbCommand.Transaction
+    Public Property UpdatedRowSource As UpdateRowSource = UpdateRowSource.Both Implements IDbCommand.UpdatedRowSource
+    Public ReadOnly Property Parameters As IDataParameterCollection = New SAParameterCollection Implements IDbCommand.Parameters
+
+    Public Function CreateParameter() As IDbDataParameter Implements IDbCommand.CreateParameter
+        Return New SAParameter
+    End Function
+
+    Private Sub CheckOpen()
+        If Connection Is Nothing OrElse Connection.State <> ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
+    End Sub
+
+    Public Function ExecuteNonQuery() As Integer Implements IDbCommand.ExecuteNonQuery
+        CheckOpen()
+        Throw New NotSupportedException(CommandText)
+    End Function
+
+    Public Function ExecuteReader() As IDataReader Implements IDbCommand.ExecuteReader
+        Return ExecuteReader(CommandBehavior.Default)
+    End Function
+
+    Public Function ExecuteReader(ByVal Behavior As CommandBehavior) As IDataReader Implements IDbCommand.ExecuteReader
+        CheckOpen()
+        Throw New NotSupportedException(CommandText)
+    End Function
+
+    Public Function ExecuteScalar() As Object Implements IDbCommand.ExecuteScalar
+        CheckOpen()
+        Throw New NotSupportedException(CommandText)
+    End Function
+
+    Public Sub Prepare() Implements IDbCommand.Prepare
+        CheckOpen()
+    End Sub
+
+    Public Sub Cancel() Implements IDbCommand.Cancel
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+    End Sub
+End Class
+
+Public Class SADataAdapter
+    Implements IDbDataAdapter
+
+    Public Property SelectCommand As IDbCommand Implements IDbDataAdapter.SelectCommand
+    Public Property InsertCommand As IDbCommand Implements IDbDataAdapter.InsertCommand
+    Public Property UpdateCommand As IDbCommand Implements IDbDataAdapter.UpdateCommand
+    Public Property DeleteCommand As IDbCommand Implements IDbDataAdapter.DeleteCommand
+    Public Property MissingMappingAction As MissingMappingAction = MissingMappingAction.Passthrough Implements IDataAdapter.MissingMappingAction
+    Public Property MissingSchemaAction As MissingSchemaAction = MissingSchemaAction.Add Implements IDataAdapter.MissingSchemaAction
+    Public ReadOnly Property TableMappings As ITableMappingCollection = New Common.DataTableMappingCollection Implements IDataAdapter.TableMappings
+
+    Public Function Fill(ByVal DataSet As DataSet) As Integer Implements IDataAdapter.Fill
+        Dim Table As DataTable = DataSet.Tables.Add()
+        Using Reader As IDataReader = SelectCommand.ExecuteReader()
+            Table.Load(Reader)
+        End Using
+        Return Table.Rows.Count
+    End Function
+
+    Public Function FillSchema(ByVal DataSet As DataSet, ByVal SchemaType As SchemaType) As DataTable() Implements IDataAdapter.FillSchema
+        Throw New NotSupportedException()
+    End Function
+
+    Public Function GetFillParameters() As IDataParameter() Implements IDataAdapter.GetFillParameters
+        Return SelectCommand.Parameters.Cast(Of IDataParameter)().ToArray()
+    End Function
+
+    Public Function Update(ByVal DataSet As DataSet) As Integer Implements IDataAdapter.Update
+        Throw New NotSupportedException()
+    End Function
+End Class
+
+Public Class SAParameter
+    Implements IDbDataParameter
+
+    Private _DbType As DbType = DbType.String
+
+    Public Property SADbType As SADbType = SADbType.NVarChar
+    Public Property ParameterName As String Implements IDataParameter.ParameterName
+    Public Property Value As Object Implements IDataParameter.Value
+    Public Property Size As Integer Implements IDbDataParameter.Size
+    Public Property Precision As Byte Implements IDbDataParameter.Precision
+    Public Property Scale As Byte Implements IDbDataParameter.Scale
+    Public Property Direction As ParameterDirection = ParameterDirection.Input Implements IDataParameter.Direction
+    Public Property SourceColumn As String Implements IDataParameter.SourceColumn
+    Public Property SourceVersion As DataRowVersion = DataRowVersion.Current Implements IDataParameter.SourceVersion
+
+    Public ReadOnly Property IsNullable As Boolean Implements IDataParameter.IsNullable
+        Get
+            Return True
+        End Get
+    End Property
+
+    ''' <summary>Setting DbType sets the SADbType that follows from it.</summary>
+    Public Property DbType As DbType Implements IDataParameter.DbType
+        Get
+            Return _DbType
+        End Get
+        Set(ByVal value As DbType)
+            Select Case value
+                Case DbType.AnsiString, DbType.AnsiStringFixedLength
+                    SADbType = SADbType.VarChar
+                Case DbType.String, DbType.StringFixedLength
+                    SADbType = SADbType.NVarChar
+                Case DbType.Int16, DbType.Int32, DbType.Byte
+                    SADbType = SADbType.Integer
+                Case DbType.Double, DbType.Single, DbType.Decimal
+                    SADbType = SADbType.Double
+                Case DbType.Date, DbType.DateTime, DbType.Time
+                    SADbType = SADbType.DateTime
+                Case DbType.Boolean
+                    SADbType = SADbType.Bit
+                Case Else
+                    Throw New NotSupportedException("DbType " & value.ToString & " has no SADbType in this stand-in.")
+            End Select
+            _DbType = value
+        End Set
+    End Property
+End Class
