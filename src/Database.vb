@@ -411,7 +411,7 @@ Public Class Database
             Dim ResultData As DataTable = Nothing
 
             Constraint = NINS(Constraint).Trim
-            If Not Constraint.ToUpper.StartsWith("WHERE") Then Constraint = "WHERE " & Constraint
+            If Constraint.Length > 0 AndAlso Not Constraint.ToUpper.StartsWith("WHERE") Then Constraint = "WHERE " & Constraint
 
             DBRead(DBConnection, ResultData, "SELECT " & ColumnName & " FROM " & TableName & " " & Constraint, , False, True, EnumConnectionType.None)
 
@@ -432,7 +432,7 @@ Public Class Database
             Dim ResultArray As New ArrayList
 
             Constraint = NINS(Constraint).Trim
-            If Not Constraint.ToUpper.StartsWith("WHERE") Then Constraint = "WHERE " & Constraint
+            If Constraint.Length > 0 AndAlso Not Constraint.ToUpper.StartsWith("WHERE") Then Constraint = "WHERE " & Constraint
 
             DBRead(DBConnection, ResultData, "SELECT " & ColumnName & " FROM " & TableName & " " & Constraint, , False, True, EnumConnectionType.None)
 
@@ -1207,7 +1207,7 @@ Public Class Database
 
                     If InsertBrackets Then
                         DBParameterList.ParameterList &= ", " & MakeBrackets(DBParameterItem.ParameterName)
-                        If ParNum = 0 Then
+                        If ParNum = DBParameterStartNumber Then
                             DBParameterList.SetList &= "SET " & MakeBrackets(DBParameterItem.ParameterName) & "=?"
                             DBParameterList.WhereList &= "WHERE " & MakeBrackets(DBParameterItem.ParameterName) & "=?"
                             DBParameterList.RealWhereList &= "SET " & MakeBrackets(DBParameterItem.ParameterName) & "=" & MakeRealValue(DBParameterItem)
@@ -1218,7 +1218,7 @@ Public Class Database
                         End If
                     Else
                         DBParameterList.ParameterList &= ", " & DBParameterItem.ParameterName
-                        If ParNum = 0 Then
+                        If ParNum = DBParameterStartNumber Then
                             DBParameterList.SetList &= "SET " & DBParameterItem.ParameterName & "=?"
                             DBParameterList.WhereList &= "WHERE " & DBParameterItem.ParameterName & "=?"
                             DBParameterList.RealWhereList &= "SET " & DBParameterItem.ParameterName & "=" & MakeRealValue(DBParameterItem)
@@ -1236,7 +1236,7 @@ Public Class Database
 
                     If InsertBrackets Then
                         DBParameterList.ParameterList &= ", " & MakeBrackets(DBParameterItem.ParameterName)
-                        If ParNum = 0 Then
+                        If ParNum = DBParameterStartNumber Then
                             DBParameterList.SetList &= "SET " & MakeBrackets(DBParameterItem.ParameterName) & "=" & DBParameterItem.ParameterName
                             DBParameterList.WhereList &= "WHERE " & MakeBrackets(DBParameterItem.ParameterName) & "=" & DBParameterItem.ParameterName
                             DBParameterList.RealWhereList &= "SET " & MakeBrackets(DBParameterItem.ParameterName) & "=" & MakeRealValue(DBParameterItem)
@@ -1247,7 +1247,7 @@ Public Class Database
                         End If
                     Else
                         DBParameterList.ParameterList &= ", " & DBParameterItem.ParameterName
-                        If ParNum = 0 Then
+                        If ParNum = DBParameterStartNumber Then
                             DBParameterList.SetList &= "SET " & DBParameterItem.ParameterName & "=" & DBParameterItem.ParameterName
                             DBParameterList.WhereList &= "WHERE " & DBParameterItem.ParameterName & "=" & DBParameterItem.ParameterName
                             DBParameterList.RealWhereList &= "SET " & DBParameterItem.ParameterName & "=" & MakeRealValue(DBParameterItem)
@@ -1625,18 +1625,18 @@ Public Class Database
         Try
             Select Case ConnectionType
                 Case EnumConnectionType.Oracle
-                    CommandString = CommandString.Replace("[", String.Empty).Replace("]", String.Empty).Replace("AS", String.Empty)
+                    CommandString = Regex.Replace(CommandString.Replace("[", String.Empty).Replace("]", String.Empty), "\bAS\b", String.Empty)
                 Case EnumConnectionType.DB2, EnumConnectionType.MySQL
                     CommandString = CommandString.Replace("[", String.Empty).Replace("]", String.Empty)
                 Case EnumConnectionType.Access
                     CommandString = CorrectLikeString(CommandString, ConnectionType)
                     CommandString = CommandString.Replace("CONVERT(INTEGER,", "VAL(")
                     CommandString = CommandString.Replace("CONVERT(FLOAT,", "VAL(")
-                    CommandString = CommandString.Replace("SUBSTRING(,", "MID(")
+                    CommandString = CommandString.Replace("SUBSTRING(", "MID(")
                 Case EnumConnectionType.SQL
                     CommandString = CorrectLikeString(CommandString, ConnectionType)
                     CommandString = CommandString.Replace("VAL(", "CONVERT(INTEGER,")
-                    CommandString = CommandString.Replace("MID(,", "SUBSTRING(")
+                    CommandString = CommandString.Replace("MID(", "SUBSTRING(")
             End Select
 
             Return CommandString
@@ -1666,6 +1666,7 @@ Public Class Database
                         For iLike As Integer = 1 To StringList.Count - 1
                             If StringList(iLike - 1).ToUpper.EndsWith("LIKE") Then
                                 NewCommand = String.Empty
+                                StringSwitch = False
                                 For iChar As Integer = 0 To StringList(iLike).Length - 1
                                     If StringList(iLike).Substring(iChar, 1) = "'" Then
                                         If StringSwitch Then
@@ -1703,6 +1704,7 @@ Public Class Database
                         For iLike As Integer = 1 To StringList.Count - 1
                             If StringList(iLike - 1).ToUpper.EndsWith("LIKE") Then
                                 NewCommand = String.Empty
+                                StringSwitch = False
                                 For iChar As Integer = 0 To StringList(iLike).Length - 1
                                     If StringList(iLike).Substring(iChar, 1) = "'" Then
                                         If StringSwitch Then

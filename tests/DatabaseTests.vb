@@ -1,10 +1,60 @@
+Imports System.Data.Odbc
+Imports System.IO
 Imports Universal4
 Imports Universal4.Database
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Database's MySQL branch against the MariaDB database that test.sh starts, on the server that
+''' U4_DB_SERVER names (localhost by default).
+''' </summary>
 Public Class DatabaseTests
+
+    Private Shared ReadOnly Server As String = If(Environment.GetEnvironmentVariable("U4_DB_SERVER"), "localhost")
 
     Public Sub New()
         DBQuiet = True
+        Assert.Equal(EnumConnectionType.MySQL, DBSConnect(Server, "universal4", "u4", "u4pass", EnumConnectionType.MySQL))
+        DBSExecute("DROP TABLE IF EXISTS Kunde")
+        DBSExecute("CREATE TABLE Kunde (ID INT, Name VARCHAR(50), Betrag DOUBLE)")
+        Assert.Equal("1", DBSInsert("Kunde", Kunde(1, "Anna", 10)))
+    End Sub
+
+    Private Shared Function Kunde(ByVal ID As Integer, ByVal Name As String, ByVal Betrag As Double) As ArrayList
+        Dim List As New ArrayList
+        DBParameterAdd(DB, List, ID, "ID", DbType.Int32)
+        DBParameterAdd(DB, List, Name, "Name", DbType.String, 50)
+        DBParameterAdd(DB, List, Betrag, "Betrag", DbType.Double)
+        Return List
+    End Function
+
+    Private Shared Function One(ByVal Name As String, ByVal Value As Object, ByVal Type As DbType) As ArrayList
+        Dim List As New ArrayList
+        DBParameterAdd(DB, List, Value, Name, Type)
+        Return List
+    End Function
+
+    Private Shared Function LogFile(ByVal Name As String) As String
+        Return Path.Combine(Application.StartupPath, Name)
+    End Function
+
+    <Fact>
+    Public Sub ConnectKeepsParametersChecksOpensAndCloses()
+        Assert.Equal("u4", DBSConnectionParameter.User)
+        Assert.Equal(EnumConnectionType.MySQL, DBSConnectionParameter.Type)
+        Assert.Same(DB, DBSConnectionParameter.Connection)
+        Dim Added As DBConnectionParameterData = DBConnectionParameter(DBConnectionParameter.Count - 1)
+        Assert.Equal("universal4", Added.Database)
+        Assert.Equal(EnumConnectionType.MySQL, Added.Type)
+        Assert.True(DBSConnectionCheck())
+        Assert.True(DBSConnectionOpen())
+        Assert.Equal(ConnectionState.Open, DB.State)
+        Assert.True(DBSConnectionClose())
+        Assert.Equal(ConnectionState.Closed, DB.State)
+
+        Assert.Equal(EnumConnectionType.None, DBSConnect(Server, "universal4", "u4", "wrong", EnumConnectionType.MySQL))
+        Assert.Equal(EnumConnectionType.None, DBSConnectionParameter.Type)
     End Sub
 
     <Fact>
@@ -15,6 +65,171 @@ Public Class DatabaseTests
         Dim Table As DataTable = Nothing
         Assert.False(DBSRead(Table, "SELECT 1"))
         Assert.Equal(-1, DBSExecute("DELETE FROM T"))
+    End Sub
+
+    <Fact>
+    Public Sub CloneOfAUserWithoutPassword()
+        Assert.Equal(EnumConnectionType.MySQL, DBSConnect(Server, "universal4", "u4nopw", "", EnumConnectionType.MySQL))
+        Dim Target As IDbConnection = Nothing
+        Assert.Equal(EnumConnectionType.MySQL, DBSClone(Target))
+        Assert.IsType(Of OdbcConnection)(Target)
+        Assert.NotSame(DB, Target)
+    End Sub
+
+    <Fact>
+    Public Sub TableCheckFindsColumnsThatExist()
+        Assert.True(DBSTableCheck("Kunde", "Name"))
+        Assert.False(DBSTableCheck("Kunde", "Nope"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadIntoTableAndReaderWithParameter()
+        Dim Table As DataTable = Nothing
+        Assert.True(DBSRead(Table, "SELECT * FROM Kunde WHERE ID=?", One("ID", 1, DbType.Int32)))
+        Assert.Equal("Anna", Table.Rows(0)("Name"))
+
+        Dim Reader As IDataReader = Nothing
+        Assert.True(DBSRead(Reader, "SELECT Name FROM Kunde WHERE ID=?", One("ID", 1, DbType.Int32)))
+        Assert.True(Reader.Read())
+        Assert.Equal("Anna", Reader("Name"))
+        Reader.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GetValueAndValuesWithAndWithoutConstraint()
+        DBSInsert("Kunde", Kunde(2, "Bert", 20))
+        Assert.Equal("Bert", DBSGetValue("Kunde", "Name", "ID=2"))
+        Assert.Equal("Anna", DBSGetValue("Kunde", "Name", "WHERE ID=1"))
+        Assert.Equal("Anna", DBSGetValue("Kunde", "Name"))
+        Assert.Equal(New ArrayList From {"Anna", "Bert"}, DBSGetValues("Kunde", "Name"))
+        Assert.Equal(New ArrayList From {"Bert"}, DBSGetValues("Kunde", "Name", "ID>1"))
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteWithParametersAndConstraintsAndCommandSet()
+        Assert.Equal(1, DBSExecute("UPDATE Kunde SET Betrag=? WHERE ID=?", One("Betrag", 99, DbType.Double), , , One("ID", 1, DbType.Int32)))
+        Assert.Equal(99.0, DBSGetValue("Kunde", "Betrag", "ID=1"))
+
+        Dim Command As IDbCommand = New OdbcCommand
+        Assert.True(DBSCommandSet(Command, "SELECT COUNT(*) FROM Kunde"))
+        Assert.Equal(1L, Convert.ToInt64(Command.ExecuteScalar()))
+        DBSConnectionClose()
+    End Sub
+
+    <Fact>
+    Public Sub ParameterListsAndUpdateByName()
+        Dim List As ArrayList = Kunde(5, "Bob", 2)
+        Assert.True(DBParameterUpdate(List, "Eva", "name"))
+        Assert.False(DBParameterUpdate(List, "x", "Nope"))
+
+        Dim All As DBParameterList = DBParameter(List)
+        Assert.Equal("ID, Name, Betrag", All.ParameterList)
+        Assert.Equal("?,?,?", All.ValueList)
+        Assert.Equal("SET ID=?, Name=?, Betrag=?", All.SetList)
+        Assert.Equal("WHERE ID=? AND Name=? AND Betrag=?", All.WhereList)
+        Assert.Equal("5,'Eva',2", All.RealValueList)
+        Assert.Equal("SET ID=5, Name='Eva', Betrag=2", All.RealWhereList)
+        Assert.Equal("[ID], [Name], [Betrag]", DBParameter(List, True).ParameterList)
+
+        Dim Rest As DBParameterList = DBParameter(List, False, 1)
+        Assert.Equal("Name, Betrag", Rest.ParameterList)
+        Assert.Equal("SET Name=?, Betrag=?", Rest.SetList)
+        Assert.Equal("WHERE Name=? AND Betrag=?", Rest.WhereList)
+        Assert.Equal("SET Name='Eva'", DBParameter(List, False, 1, 1).RealWhereList)
+
+        Assert.Equal("5, Eva, 2", DBValues(List))
+        Assert.Equal(", 5, Eva, 2", DBValues(List, True))
+    End Sub
+
+    <Fact>
+    Public Sub InsertAndUpdateWriteRowsOrReturnTheirSql()
+        Assert.Equal("INSERT INTO Kunde(ID, Name, Betrag) VALUES (3,'Carl',30)", DBSInsert("Kunde", Kunde(3, "Carl", 30), False, True))
+        Assert.Equal("1", DBSInsert("Kunde", Kunde(3, "Carl", 30)))
+        Assert.Equal("Carl", DBSGetValue("Kunde", "Name", "ID=3"))
+
+        Assert.Equal("UPDATE Kunde SET Name='Cora' WHERE ID=3", DBSUpdate("Kunde", One("Name", "Cora", DbType.String), "ID=3", False, True))
+        Assert.Equal("1", DBSUpdate("Kunde", One("Name", "Cora", DbType.String), "ID=3"))
+        Assert.Equal("Cora", DBSGetValue("Kunde", "Name", "ID=3"))
+
+        Assert.Equal("1", DBSUpdate("Kunde", One("Name", "Cleo", DbType.String), One("ID", 3, DbType.Int32)))
+        Assert.Equal("Cleo", DBSGetValue("Kunde", "Name", "ID=3"))
+    End Sub
+
+    <Fact>
+    Public Sub NewIDOnEmptyTableAndAfterRows()
+        DBSExecute("DROP TABLE IF EXISTS Leer")
+        DBSExecute("CREATE TABLE Leer (ID INT)")
+        Assert.Equal(1, NewID("Leer"))
+        DBSInsert("Kunde", Kunde(7, "Gus", 0))
+        Assert.Equal(8, NewID(DB, "Kunde"))
+        Assert.Equal(0, NewID("Nope"))
+    End Sub
+
+    <Fact>
+    Public Sub CorrectCommandStringPerDialect()
+        Assert.Equal("SELECT * FROM T WHERE A LIKE 'x%' AND B LIKE 'y_'", DBCorrectCommandString("SELECT * FROM T WHERE A LIKE 'x*' AND B LIKE 'y?'", EnumConnectionType.SQL))
+        Assert.Equal("SELECT * FROM T WHERE A LIKE '[0-9]%' AND B LIKE 'y%'", DBCorrectCommandString("SELECT * FROM T WHERE A LIKE '#*' AND B LIKE 'y*'", EnumConnectionType.Access))
+        Assert.Equal("SELECT A FROM T", DBCorrectCommandString("SELECT [A] FROM [T]", EnumConnectionType.MySQL))
+        Assert.Equal("SELECT LASTNAME  N FROM T", DBCorrectCommandString("SELECT LASTNAME AS N FROM [T]", EnumConnectionType.Oracle))
+        Assert.Equal("SELECT SUBSTRING(Name,1,2), CONVERT(INTEGER,X) FROM T", DBCorrectCommandString("SELECT MID(Name,1,2), VAL(X) FROM T", EnumConnectionType.SQL))
+        Assert.Equal("SELECT MID(Name,1,2), VAL(X), VAL(Y) FROM T", DBCorrectCommandString("SELECT SUBSTRING(Name,1,2), CONVERT(INTEGER,X), CONVERT(FLOAT,Y) FROM T", EnumConnectionType.Access))
+    End Sub
+
+    <Fact>
+    Public Sub DateLiteralsPerType()
+        Dim D As Date = #3/1/2024 1:45:00 PM#
+        Assert.Equal("'20240301'", DBDate(D))
+        Assert.Equal("#2024/3/2#", DBDate(D, EnumConnectionType.Access, 1))
+        Assert.Equal("TIMESTAMP'2024-03-01 00:00:00'", DBDate(D, EnumConnectionType.Oracle))
+        Assert.Equal("'2024-03-01-00.00.00'", DBDate(D, EnumConnectionType.DB2))
+        Assert.Equal("'2024-03-01'", DBSDate(D))
+        Assert.Equal("'20240301 13:45:00'", DBDateTime(D))
+        Assert.Equal("#2024/3/1 13:46:00#", DBDateTime(D, EnumConnectionType.Access, 1))
+        Assert.Equal("TIMESTAMP'2024-03-01 13:45:00'", DBDateTime(D, EnumConnectionType.Oracle))
+        Assert.Equal("'2024-03-01-13.45.00'", DBDateTime(D, EnumConnectionType.DB2))
+        Assert.Equal("'2024-03-01'", DBSDateTime(D))
+    End Sub
+
+    <Fact>
+    Public Sub NullSafeConversions()
+        Assert.Equal("", NINS(Nothing))
+        Assert.Equal("d", NINS(DBNull.Value, "d"))
+        Assert.Equal("5x", NINS(5, , "x"))
+        Assert.Equal(0.0, NIND(DBNull.Value))
+        Assert.Equal(3.5, NIND(2.5, , 1))
+        Assert.Equal(7, NINI("7"))
+        Assert.Equal(3, NINI("x", 3))
+        Assert.Equal(4, NINI(Nothing, 4))
+        Assert.True(NINB(1))
+        Assert.True(NINB(-1))
+        Assert.False(NINB("TRUE"))
+        Assert.True(NINB("TRUE", True))
+        Assert.False(NINB(DBNull.Value))
+        Assert.Equal(New Date, NINT(Nothing))
+        Assert.Equal(#3/1/2024#, NINT(#3/1/2024 1:45:00 PM#, , EnumTimeType.DateOnly))
+        Assert.Equal(#3/1/2024#, NINT(DBNull.Value, "2024-03-01"))
+    End Sub
+
+    <Fact>
+    Public Sub DebugWritesDebugLogBesideTheProgram()
+        File.Delete(LogFile("Debug.Log"))
+        Database.Debug = True
+        Try
+            DBSTableCheck("Kunde", "Name")
+        Finally
+            Database.Debug = False
+        End Try
+        Assert.Contains("DBTableCheck: CommandText SELECT Name FROM Kunde", File.ReadAllText(LogFile("Debug.Log")))
+    End Sub
+
+    <Fact>
+    Public Sub FailingStatementsReturnErrorValuesAndWriteErrorLog()
+        File.Delete(LogFile("ERROR.LOG"))
+        Assert.Equal(-1, DBSExecute("INSERT INTO Nope VALUES (1)"))
+        Dim Table As DataTable = Nothing
+        Assert.False(DBSRead(Table, "SELECT * FROM Nope"))
+        Assert.Null(DBSGetValue("Nope", "ID"))
+        Assert.Contains("Nope", File.ReadAllText(LogFile("ERROR.LOG")))
     End Sub
 
 End Class
