@@ -742,9 +742,10 @@ Public Class FileIO
         Try
             sTmp = String.Empty
 
-            ' LF is dropped and the text is split on CR, which handles CRLF line ends. A
-            ' missing file yields one empty element and so an empty list.
-            data = FileRead(File, 0, Encoding, AutoDetectEncoding).Replace(vbLf, String.Empty).Split(CChar(vbCr))
+            ' CR is dropped and the text is split on LF, which handles CRLF and LF line ends
+            ' (INIWrite writes LF under Mono). A missing file yields one empty element and so
+            ' an empty list.
+            data = FileRead(File, 0, Encoding, AutoDetectEncoding).Replace(vbCr, String.Empty).Split(CChar(vbLf))
 
             For i As Integer = 0 To data.Length - 1
                 sTmp = data(i).Trim
@@ -808,7 +809,7 @@ Public Class FileIO
         Try
             sTmp = String.Empty
 
-            data = FileRead(File, 0, Encoding, AutoDetectEncoding).Replace(vbLf, String.Empty).Split(CChar(vbCr))
+            data = FileRead(File, 0, Encoding, AutoDetectEncoding).Replace(vbCr, String.Empty).Split(CChar(vbLf))
 
             For i As Integer = 0 To data.Length - 1
                 sTmp = data(i).Trim

@@ -1071,7 +1071,7 @@ Public Class Functions
             getSystemInformation.Machine.DomainName = Environment.UserDomainName
 
             ' Collecting environment
-            Param.Clear()
+            Param = New ArrayList
             ' Each variable is stored as one "name=value" string.
             For Each De In Environment.GetEnvironmentVariables
                 Param.Add(De.Key.ToString & "=" & De.Value.ToString)
