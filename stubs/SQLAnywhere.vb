@@ -1,7 +1,7 @@
 ' A stand-in for the SQL Anywhere ADO.NET provider (iAnywhere.Data.SQLAnywhere), not the provider itself.
 ' No registry serves that provider and no SQL Anywhere server can be had here, so it holds only the members
-' that Universal4's Database calls. A connection keeps its connection string, but Open always fails; commands,
-' adapters and parameters keep what is set on them until they would need the server.
+' that Universal4's Database calls. A connection keeps its connection string, but Open always fails, so it
+' stays closed; commands, adapters and parameters keep what is set on them until they would need the server.
 
 Public Enum SADbType
     VarChar
@@ -14,8 +14,6 @@ End Enum
 
 Public Class SAConnection
     Implements IDbConnection
-
-    Private _State As ConnectionState = ConnectionState.Closed
 
     Public Sub New(ByVal ConnectionString As String)
         Me.ConnectionString = ConnectionString
@@ -37,21 +35,19 @@ Public Class SAConnection
 
     Public ReadOnly Property State As ConnectionState Implements IDbConnection.State
         Get
-            Return _State
+            Return ConnectionState.Closed
         End Get
     End Property
 
     Public Sub Open() Implements IDbConnection.Open
-        Throw New InvalidOperationException("No SQL Anywhere server is reachable here (" & ConnectionString & ")")
+        Throw New InvalidOperationException("No SQL Anywhere server is reachable here.")
     End Sub
 
     Public Sub Close() Implements IDbConnection.Close
-        _State = ConnectionState.Closed
     End Sub
 
     Public Function GetSchema(ByVal CollectionName As String, ByVal Restrictions As String()) As DataTable
-        If _State <> ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
-        Throw New NotSupportedException(CollectionName)
+        Throw New InvalidOperationException("The connection is not open.")
     End Function
 
     Public Function BeginTransaction() As IDbTransaction Implements IDbConnection.BeginTransaction

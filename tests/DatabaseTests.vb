@@ -156,6 +156,40 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub CopyNeedsSchemaMetadataThatMonoOdbcLacks()
+        DBSExecute("DROP TABLE IF EXISTS Ziel")
+        DBSExecute("CREATE TABLE Ziel (ID INT, Name VARCHAR(50), Betrag DOUBLE)")
+        Assert.False(DBSCopy("Kunde", "Ziel"))
+        Assert.Empty(DBSGetValues("Ziel", "ID"))
+    End Sub
+
+    <Fact>
+    Public Sub FieldTypesFromASchemeTable()
+        Assert.Equal(OleDb.OleDbType.VarChar, GetOleDbType(EnumFieldType._Char, 50))
+        Assert.Equal(OleDb.OleDbType.LongVarChar, GetOleDbType(EnumFieldType._Char, 300))
+        Assert.Equal(OleDb.OleDbType.LongVarWChar, GetOleDbType(EnumFieldType._WChar))
+        Assert.Equal(OleDb.OleDbType.VarWChar, GetOleDbType(EnumFieldType._WChar, 10))
+        Assert.Equal(OleDb.OleDbType.DBTimeStamp, GetOleDbType(EnumFieldType._Date))
+        Assert.Equal(OleDb.OleDbType.IUnknown, GetOleDbType(CType(99, EnumFieldType)))
+
+        Dim Scheme As New DataTable
+        Scheme.Columns.Add("COLUMN_NAME")
+        Scheme.Columns.Add("COLUMN_FLAGS", GetType(Integer))
+        Scheme.Columns.Add("IS_NULLABLE", GetType(Boolean))
+        Scheme.Columns.Add("DATA_TYPE", GetType(Integer))
+        Scheme.Columns.Add("DATA_TYPE_NAME")
+        Scheme.Columns.Add("CHARACTER_MAXIMUM_LENGTH", GetType(Long))
+        Scheme.Rows.Add("Name", 0, True, EnumFieldType._Char, "Char", 50)
+        Scheme.Rows.Add("ID", 0, False, EnumFieldType._Integer, "Integer", DBNull.Value)
+        Assert.Equal(OleDb.OleDbType.VarChar, GetOleDbType(Scheme, "Name"))
+        Assert.Equal(OleDb.OleDbType.Integer, GetOleDbType(Scheme, "ID"))
+        Assert.Equal(OleDb.OleDbType.IUnknown, GetOleDbType(Scheme, "Nope"))
+        Assert.Equal(50, GetOleDbSize(Scheme, "Name"))
+        Assert.Equal(0, GetOleDbSize(Scheme, "ID"))
+        Assert.Equal(0, GetOleDbSize(Scheme, "Nope"))
+    End Sub
+
+    <Fact>
     Public Sub NewIDOnEmptyTableAndAfterRows()
         DBSExecute("DROP TABLE IF EXISTS Leer")
         DBSExecute("CREATE TABLE Leer (ID INT)")
