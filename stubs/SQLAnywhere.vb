@@ -1,7 +1,9 @@
 ' A stand-in for the SQL Anywhere ADO.NET provider (iAnywhere.Data.SQLAnywhere), not the provider itself.
 ' No registry serves that provider and no SQL Anywhere server can be had here, so it holds only the members
-' that Universal4's Database calls. A connection keeps its connection string, but Open always fails, so it
-' stays closed; commands, adapters and parameters keep what is set on them until they would need the server.
+' that Universal4's Database calls and hands them on to MariaDB through ODBC (driver "MariaDB Unicode"):
+' a connection opens the server HOST, database DBN, user UID and password PWD of its connection string (ENG
+' has no counterpart) with the session's sql_mode MSSQL, so [names] work; commands run there with their
+' parameters for the ? placeholders, and GetSchema answers from information_schema.
 
 Public Enum SADbType
     VarChar
@@ -33,21 +35,83 @@ Public Class SAConnection
         End Get
     End Property
 
+    ''' <summary>The MariaDB connection that this one hands on to, from its last Open.</summary>
+    Friend Inner As OdbcConnection
+
     Public ReadOnly Property State As ConnectionState Implements IDbConnection.State
         Get
-            Return ConnectionState.Closed
+            Return If(Inner Is Nothing, ConnectionState.Closed, Inner.State)
         End Get
     End Property
 
+    Private Function Part(ByVal Name As String) As String
+        Return Text.RegularExpressions.Regex.Match(ConnectionString, "\b" & Name & "=([^;]*)").Groups(1).Value
+    End Function
+
     Public Sub Open() Implements IDbConnection.Open
-        Throw New InvalidOperationException("No SQL Anywhere server is reachable here.")
+        Inner = New OdbcConnection("Driver={MariaDB Unicode};Server=" & Part("HOST").TrimEnd(")"c) & ";Database=" & Part("DBN") & ";UID=" & Part("UID") & ";PWD=" & Part("PWD"))
+        Inner.Open()
+        Using Command As New OdbcCommand("SET SESSION sql_mode='MSSQL'", Inner)
+            Command.ExecuteNonQuery()
+        End Using
     End Sub
 
     Public Sub Close() Implements IDbConnection.Close
+        If Inner IsNot Nothing Then Inner.Close()
     End Sub
 
+    ''' <summary>
+    ''' "Tables" with restriction 3 "TABLE" or "VIEW": the connected database's tables or views.
+    ''' "Columns" with restriction 2 a table name: its columns, DATA_TYPE as the SADbType that fits.
+    ''' </summary>
     Public Function GetSchema(ByVal CollectionName As String, ByVal Restrictions As String()) As DataTable
-        Throw New InvalidOperationException("The connection is not open.")
+        Dim Schema As New DataTable(CollectionName)
+        Dim Command As New OdbcCommand With {.Connection = Inner}
+        Select Case CollectionName
+            Case "Tables"
+                Schema.Columns.Add("TABLE_NAME")
+                Schema.Columns.Add("TABLE_TYPE")
+                Schema.Columns.Add("DATE_CREATED", GetType(DateTime))
+                Command.CommandText = "SELECT TABLE_NAME, IF(TABLE_TYPE='VIEW','VIEW','TABLE') AS TYPE, CREATE_TIME FROM information_schema.TABLES WHERE TABLE_SCHEMA=DATABASE() AND IF(TABLE_TYPE='VIEW','VIEW','TABLE')=? ORDER BY TABLE_NAME"
+                Command.Parameters.AddWithValue("@TABLE_TYPE", Restrictions(3))
+            Case "Columns"
+                Schema.Columns.Add("COLUMN_NAME")
+                Schema.Columns.Add("IS_NULLABLE", GetType(Boolean))
+                Schema.Columns.Add("DATA_TYPE", GetType(Integer))
+                Schema.Columns.Add("CHARACTER_MAXIMUM_LENGTH", GetType(Long))
+                Command.CommandText = "SELECT COLUMN_NAME, IS_NULLABLE, DATA_TYPE, CHARACTER_MAXIMUM_LENGTH FROM information_schema.COLUMNS WHERE TABLE_SCHEMA=DATABASE() AND TABLE_NAME=? ORDER BY ORDINAL_POSITION"
+                Command.Parameters.AddWithValue("@TABLE_NAME", Restrictions(2))
+            Case Else
+                Throw New NotSupportedException("Schema collection " & CollectionName & " is not in this stand-in.")
+        End Select
+        Using Command
+            Using Reader As OdbcDataReader = Command.ExecuteReader()
+                While Reader.Read()
+                    If CollectionName = "Tables" Then
+                        Schema.Rows.Add(Reader(0), Reader(1), Reader(2))
+                    Else
+                        Schema.Rows.Add(Reader(0), CStr(Reader(1)) = "YES", SADbTypeOf(CStr(Reader(2))), Reader(3))
+                    End If
+                End While
+            End Using
+        End Using
+        Return Schema
+    End Function
+
+    ''' <summary>The SADbType that fits a MariaDB column type; character, text and other types read as VarChar.</summary>
+    Private Shared Function SADbTypeOf(ByVal MariaDBType As String) As SADbType
+        Select Case MariaDBType.ToLower
+            Case "tinyint", "smallint", "mediumint", "int", "bigint"
+                Return SADbType.Integer
+            Case "float", "double", "decimal"
+                Return SADbType.Double
+            Case "date", "time", "datetime", "timestamp", "year"
+                Return SADbType.DateTime
+            Case "bit"
+                Return SADbType.Bit
+            Case Else
+                Return SADbType.VarChar
+        End Select
     End Function
 
     Public Function BeginTransaction() As IDbTransaction Implements IDbConnection.BeginTransaction
@@ -55,11 +119,11 @@ Public Class SAConnection
     End Function
 
     Public Function BeginTransaction(ByVal Level As IsolationLevel) As IDbTransaction Implements IDbConnection.BeginTransaction
-        Throw New InvalidOperationException("The connection is not open.")
+        Throw New NotSupportedException()
     End Function
 
     Public Sub ChangeDatabase(ByVal DatabaseName As String) Implements IDbConnection.ChangeDatabase
-        Throw New InvalidOperationException("The connection is not open.")
+        Throw New NotSupportedException()
     End Sub
 
     Public Function CreateCommand() As IDbCommand Implements IDbConnection.CreateCommand
@@ -119,9 +183,20 @@ Public Class SACommand
         If Connection Is Nothing OrElse Connection.State <> ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
     End Sub
 
-    Public Function ExecuteNonQuery() As Integer Implements IDbCommand.ExecuteNonQuery
+    ''' <summary>This command's text on the connection's MariaDB connection, its parameters in order for the ? placeholders.</summary>
+    Private Function OnServer() As OdbcCommand
         CheckOpen()
-        Throw New NotSupportedException(CommandText)
+        Dim Command As New OdbcCommand(CommandText, CType(Connection, SAConnection).Inner) With {.CommandTimeout = CommandTimeout}
+        For Each Parameter As SAParameter In Parameters
+            Command.Parameters.Add(New OdbcParameter(Parameter.ParameterName, Parameter.Value) With {.DbType = Parameter.DbType, .Size = Parameter.Size})
+        Next
+        Return Command
+    End Function
+
+    Public Function ExecuteNonQuery() As Integer Implements IDbCommand.ExecuteNonQuery
+        Using Command As OdbcCommand = OnServer()
+            Return Command.ExecuteNonQuery()
+        End Using
     End Function
 
     Public Function ExecuteReader() As IDataReader Implements IDbCommand.ExecuteReader
@@ -129,13 +204,13 @@ Public Class SACommand
     End Function
 
     Public Function ExecuteReader(ByVal Behavior As CommandBehavior) As IDataReader Implements IDbCommand.ExecuteReader
-        CheckOpen()
-        Throw New NotSupportedException(CommandText)
+        Return OnServer().ExecuteReader(Behavior)
     End Function
 
     Public Function ExecuteScalar() As Object Implements IDbCommand.ExecuteScalar
-        CheckOpen()
-        Throw New NotSupportedException(CommandText)
+        Using Command As OdbcCommand = OnServer()
+            Return Command.ExecuteScalar()
+        End Using
     End Function
 
     Public Sub Prepare() Implements IDbCommand.Prepare
