@@ -6,8 +6,8 @@ Imports Universal4.Database
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Database's MySQL branch against the MariaDB database that test.sh starts, on the server that
-''' U4_DB_SERVER names (localhost by default).
+''' Database's MySQL branch, and its SQL Anywhere branch through the stand-in, against the MariaDB
+''' database that test.sh starts, on the server that U4_DB_SERVER names (localhost by default).
 ''' </summary>
 Public Class DatabaseTests
 
@@ -58,13 +58,48 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub ConnectOracleAndSqlAnywhereGiveNoneHere()
+    Public Sub ConnectOracleGivesNoneHereAndSqlAnywhereChecksItsPassword()
         Dim Oracle As IDbConnection = Nothing
         Assert.Equal(EnumConnectionType.None, DBConnect(Oracle, "localhost", "XE", "u", "p", EnumConnectionType.Oracle))
-        Assert.Equal(EnumConnectionType.None, DBSConnect("localhost", "demo", "demo", "dba", "sql"))
+        Assert.Equal(EnumConnectionType.None, DBSConnect(Server, "probe", "universal4", "u4", "wrong"))
+        Assert.Equal(EnumConnectionType.Sybase_Windows, DBSConnect(Server, "probe", "universal4", "u4", "u4pass"))
+        Dim Target As IDbConnection = Nothing
+        Assert.Equal(EnumConnectionType.Sybase_Windows, DBSClone(Target))
+    End Sub
+
+    <Fact>
+    Public Sub SqlAnywhereWritesAndReadsBracketedNames()
+        DBSConnect(Server, "probe", "universal4", "u4", "u4pass")
+        DBSExecute("DROP TABLE IF EXISTS [Lager]")
+        DBSExecute("CREATE TABLE [Lager] ([ID] INT, [Name] VARCHAR(50))")
+        Dim Row As New ArrayList
+        DBParameterAdd(DB, Row, 1, "ID", DbType.Int32)
+        DBParameterAdd(DB, Row, "Anna", "Name", DbType.String, 50)
+        Assert.Equal("1", DBSInsert("Lager", Row, True))
+        DBParameterUpdate(Row, 2, "ID")
+        DBParameterUpdate(Row, "Bert", "Name")
+        Assert.Equal("1", DBSInsert("Lager", Row, True))
+
         Dim Table As DataTable = Nothing
-        Assert.False(DBSRead(Table, "SELECT 1"))
-        Assert.Equal(-1, DBSExecute("DELETE FROM T"))
+        Assert.True(DBSRead(Table, "SELECT [Name] FROM [Lager] WHERE [ID]=?", One("ID", 2, DbType.Int32)))
+        Assert.Equal("Bert", Table.Rows(0)("Name"))
+        Assert.Equal(3, NewID("Lager"))
+    End Sub
+
+    <Fact>
+    Public Sub SqlAnywhereListsTablesViewsAndColumns()
+        DBSConnect(Server, "probe", "universal4", "u4", "u4pass")
+        DBSExecute("CREATE OR REPLACE VIEW [KundeSicht] AS SELECT [Name] FROM [Kunde]")
+        Dim Tables As DataTable = DBSTables()
+        Assert.Equal("TABLE", Tables.Select("TABLE_NAME='Kunde'")(0)("TABLE_TYPE"))
+        Assert.IsType(Of Date)(Tables.Select("TABLE_NAME='Kunde'")(0)("DATE_CREATED"))
+        Assert.Equal("VIEW", Tables.Select("TABLE_NAME='KundeSicht'")(0)("TABLE_TYPE"))
+
+        Dim Columns As DataTable = DBSColumns("Kunde")
+        Assert.Equal({"ID", "Name", "Betrag"}, Columns.Rows.Cast(Of DataRow).Select(Function(Column) Column("COLUMN_NAME")))
+        Assert.Equal({"Integer", "VarChar", "Double"}, Columns.Rows.Cast(Of DataRow).Select(Function(Column) Column("DATA_TYPE_NAME")))
+        Assert.Equal(50L, Columns.Rows(1)("CHARACTER_MAXIMUM_LENGTH"))
+        Assert.True(CBool(Columns.Rows(1)("IS_NULLABLE")))
     End Sub
 
     <Fact>
@@ -155,6 +190,8 @@ Public Class DatabaseTests
         Assert.Equal("Cleo", DBSGetValue("Kunde", "Name", "ID=3"))
     End Sub
 
+    ' On the MySQL branch DBCopy stops at DBColumns, which gives Nothing without Mono's ODBC schema metadata;
+    ' with metadata (SQL Anywhere branch) it would build OleDbParameters, which Mono does not implement.
     <Fact>
     Public Sub CopyNeedsSchemaMetadataThatMonoOdbcLacks()
         DBSExecute("DROP TABLE IF EXISTS Ziel")
