@@ -49,7 +49,7 @@ Public Class FileIO
                 sw.WriteLine(Indent & "UserText:       " & Replace(Database.NINS(Text, "", ""), vbCrLf, vbCrLf & Indent))
             End If
             If ShowErrorMessage Then
-                MessageBox.Show(Exception.Message, Exception.TargetSite.Name, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(Exception.Message, If(Exception.TargetSite IsNot Nothing, Exception.TargetSite.Name, ""), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
             Return True
         Catch ex As System.Exception
@@ -464,6 +464,7 @@ Public Class FileIO
                             ' The value is everything after the first "=", trimmed, so values
                             ' may themselves contain "=": "Path = a=b" yields "a=b".
                             ret = Line.Substring(Line.IndexOf("=") + 1).Trim
+                            StreamReader.Close()
 
                             ' Decoding comes before the type conversion below, so the
                             ' conversion sees the decoded text.
@@ -576,7 +577,7 @@ Public Class FileIO
                         If Key <> "" Then
                             ' With a Key, every other line of the section, the header
                             ' included, is kept.
-                            If Not strData.Trim.ToUpper.StartsWith(Key.ToUpper) Then alFile.Add(strData)
+                            If Not (strData.Trim.ToUpper.StartsWith(Key.ToUpper & " =") Or strData.Trim.ToUpper.StartsWith(Key.ToUpper & "=")) Then alFile.Add(strData)
                         End If
                     Else
                         alFile.Add(strData)
@@ -815,7 +816,7 @@ Public Class FileIO
                 sTmp = data(i).Trim
                 ' Section headers are ignored, so values come from every section in file
                 ' order. Only lines containing "=" count.
-                If sTmp.ToUpper.Trim.StartsWith(Key.ToUpper.Trim) AndAlso sTmp.Contains("=") Then
+                If (sTmp.ToUpper.StartsWith(Key.ToUpper.Trim & " =") Or sTmp.ToUpper.StartsWith(Key.ToUpper.Trim & "=")) AndAlso sTmp.Contains("=") Then
                     alValues.Add(sTmp.Substring(sTmp.IndexOf("=") + 1).Trim)
                 End If
             Next
@@ -1014,9 +1015,10 @@ Public Class FileIO
             ' a folder.
             If System.IO.File.Exists(strConfigFile) Then
                 If Decrypt Then
-                    ' INIRead is called without Decrypt, and the value it returns is decoded
-                    ' here, matching the single encoding done in ConfigWrite.
-                    Return Base64ToText(Database.NINS(INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding), "", ""), False)
+                    ' INIRead decodes the stored value before converting it to the type of
+                    ' DefaultValue, and returns a missing key's DefaultValue as is; this
+                    ' reverses the single encoding done in ConfigWrite.
+                    Return INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding, True)
                 Else
                     Return INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding)
                 End If

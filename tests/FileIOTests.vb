@@ -73,11 +73,13 @@ Public Class FileIOTests
         Assert.Equal({"Main", "Other"}, FileIO.INIGetSections(File).Cast(Of String)())
         Assert.True(FileIO.INIWrite(File, "Other", "Name", "Zoe"))
         Assert.Equal({"Bob", "Zoe"}, FileIO.INIGetValues(File, "name").Cast(Of String)())
+        Assert.True(FileIO.INIWrite(File, "Main", "Counter", 1))
+        Assert.Equal({"42"}, FileIO.INIGetValues(File, "Count").Cast(Of String)())
 
         Assert.True(FileIO.INIRemoveKey(File, "MAIN", "Count"))
         Assert.DoesNotContain("Count = 42", Lines(File))
         Assert.True(FileIO.INIRemoveKey(File, "Other"))
-        Assert.Equal({"[Main]", "Secret = Z2VoZWlt", "Flag = True", "name = Bob"}, Lines(File))
+        Assert.Equal({"[Main]", "Counter = 1", "Secret = Z2VoZWlt", "Flag = True", "name = Bob"}, Lines(File))
 
         Assert.False(FileIO.INIWrite(File, " ", "Key", "x"))
         Assert.False(FileIO.INIWrite("", "Main", "Key", "x"))
@@ -127,6 +129,11 @@ Public Class FileIOTests
             Assert.Equal({"[Main]", "Key = Z2VtZWluc2Ft"}, Lines(Path.Combine(Shared_, "Config.Dat")))
             Assert.Equal("privat", FileIO.ConfigRead("U4Test", "Main", "Key"))
             Assert.Equal("gemeinsam", FileIO.ConfigRead("U4Test", "Main", "Key", "", False, , , True))
+            Assert.True(FileIO.ConfigWrite("U4Test", "Main", "Zahl", 5, , , , True))
+            Assert.Equal(0, Closing(Sub()
+                                        Assert.Equal(5, FileIO.ConfigRead("U4Test", "Main", "Zahl", 0, , , , True))
+                                        Assert.Equal("d", FileIO.ConfigRead("U4Test", "Main", "Missing", "d", , , , True))
+                                    End Sub))
 
             Assert.True(FileIO.ConfigSWrite("Main", "Zahl", 5))
             Assert.Equal(5, FileIO.ConfigSRead("Main", "Zahl", 0))
