@@ -235,13 +235,13 @@ Public Class Functions
     ''' <remarks>Die Zeilenumbrüche dürfen NICHT gemischt sein (ENTWEDER "vbLf" ODER  "Chr(13)&amp;Chr(10)")</remarks>
     Public Shared Function StringToByte(ByVal Text As String) As Byte()
 
-        ' Reverses ByteToString. Every LF is removed before splitting on CR, so CR LF and CR
-        ' separated text give the same entries. Entries that are empty or only whitespace are
-        ' skipped.
+        ' Reverses ByteToString. Every LF becomes a CR before splitting on CR, so CR LF, CR and
+        ' LF separated text give the same entries. Entries that are empty or only whitespace
+        ' are skipped.
         Try
 
             ' Variables needed
-            Dim StringArray() As String = Text.Replace(vbLf, String.Empty).Split(CType(vbCr, Char)) ' convert to string array after removing double line feeds
+            Dim StringArray() As String = Text.Replace(vbLf, vbCr).Split(CType(vbCr, Char)) ' convert to string array, line feeds taken as line ends
             Dim Convertion As New List(Of Byte) ' the converted array value
             For CountCharacters As Long = 0 To StringArray.Length - 1
                 If StringArray(CountCharacters).Trim.Length > 0 Then ' without empty bytes

@@ -85,6 +85,7 @@ Public Class FunctionsTests
         Dim Text As String = "72" & vbCr & "0" & vbCr & "255"
         Assert.Equal(Text, ByteToString({72, 0, 255}))
         Assert.Equal(New Byte() {72, 0, 255}, StringToByte("72" & vbCrLf & vbCrLf & "0" & vbCr & "255"))
+        Assert.Equal(New Byte() {1, 2}, StringToByte("1" & vbLf & "2"))
         Assert.Equal(CByte(1), BoolToByte(True))
         Assert.Equal(CByte(1), BoolToByte(False, 255, 1))
         Assert.True(ByteToBool(255))
