@@ -503,6 +503,7 @@ Public Class Database
 
             Return True
         Catch ex As Exception
+            If AutoCloseConnection AndAlso DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
             WriteDebug("DBRead: " & ex.Message)
             FileIO.WriteErrorLog(ex, Nothing, Not DBQuiet, "ERROR.LOG", False)
             If DBNothingOnError Then
@@ -510,6 +511,7 @@ Public Class Database
             End If
             Return False
         Finally
+            If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
             dbParameter = Nothing
         End Try
@@ -574,7 +576,7 @@ Public Class Database
             DBDataSet = New DataSet
             DBDataAdapter.Fill(DBDataSet)
             DBTable = DBDataSet.Tables(0)
-            If DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
+            If AutoCloseConnection AndAlso DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
 
             WriteDebug("DBRead: DBTable")
 
@@ -591,6 +593,7 @@ Public Class Database
                 If DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
             End If
 
+            If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
             DBDataAdapter = Nothing
             dbParameter = Nothing
@@ -665,6 +668,7 @@ Public Class Database
             If AutoCloseConnection Then
                 If DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
             End If
+            If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
             dbParameter = Nothing
         End Try
@@ -1792,7 +1796,7 @@ Public Class Database
                 Case EnumConnectionType.DB2
                     Return "'" & Format(vbDate, "yyyy-MM-dd-HH.mm.ss") & "'"
                 Case EnumConnectionType.Sybase_Windows, EnumConnectionType.MySQL
-                    Return "'" & Format(vbDate, "yyyy-MM-dd") & "'"
+                    Return "'" & Format(vbDate, "yyyy-MM-dd HH:mm:ss") & "'"
                 Case Else
                     Return vbDate.ToShortDateString
             End Select

@@ -120,14 +120,16 @@ Public Class DatabaseTests
     <Fact>
     Public Sub ReadIntoTableAndReaderWithParameter()
         Dim Table As DataTable = Nothing
-        Assert.True(DBSRead(Table, "SELECT * FROM Kunde WHERE ID=?", One("ID", 1, DbType.Int32)))
+        Dim ID As ArrayList = One("ID", 1, DbType.Int32)
+        Assert.True(DBSRead(Table, "SELECT * FROM Kunde WHERE ID=?", ID))
         Assert.Equal("Anna", Table.Rows(0)("Name"))
 
         Dim Reader As IDataReader = Nothing
-        Assert.True(DBSRead(Reader, "SELECT Name FROM Kunde WHERE ID=?", One("ID", 1, DbType.Int32)))
+        Assert.True(DBSRead(Reader, "SELECT Name FROM Kunde WHERE ID=?", ID))
         Assert.True(Reader.Read())
         Assert.Equal("Anna", Reader("Name"))
         Reader.Close()
+        Assert.True(DBSRead(Table, "SELECT * FROM Kunde WHERE ID=?", ID))
     End Sub
 
     <Fact>
@@ -179,8 +181,12 @@ Public Class DatabaseTests
     <Fact>
     Public Sub InsertAndUpdateWriteRowsOrReturnTheirSql()
         Assert.Equal("INSERT INTO Kunde(ID, Name, Betrag) VALUES (3,'Carl',30)", DBSInsert("Kunde", Kunde(3, "Carl", 30), False, True))
-        Assert.Equal("1", DBSInsert("Kunde", Kunde(3, "Carl", 30)))
+        Dim Row As ArrayList = Kunde(3, "Carl", 30)
+        Assert.Equal("1", DBSInsert("Kunde", Row))
         Assert.Equal("Carl", DBSGetValue("Kunde", "Name", "ID=3"))
+        Assert.True(DBParameterUpdate(Row, 4, "ID"))
+        Assert.Equal("1", DBSInsert("Kunde", Row))
+        Assert.Equal("Carl", DBSGetValue("Kunde", "Name", "ID=4"))
 
         Assert.Equal("UPDATE Kunde SET Name='Cora' WHERE ID=3", DBSUpdate("Kunde", One("Name", "Cora", DbType.String), "ID=3", False, True))
         Assert.Equal("1", DBSUpdate("Kunde", One("Name", "Cora", DbType.String), "ID=3"))
@@ -258,7 +264,7 @@ Public Class DatabaseTests
         Assert.Equal("#2024/3/1 13:46:00#", DBDateTime(D, EnumConnectionType.Access, 1))
         Assert.Equal("TIMESTAMP'2024-03-01 13:45:00'", DBDateTime(D, EnumConnectionType.Oracle))
         Assert.Equal("'2024-03-01-13.45.00'", DBDateTime(D, EnumConnectionType.DB2))
-        Assert.Equal("'2024-03-01'", DBSDateTime(D))
+        Assert.Equal("'2024-03-01 13:45:00'", DBSDateTime(D))
     End Sub
 
     <Fact>
