@@ -268,7 +268,7 @@ Public Class FileIO
         Dim strData As String
         Dim sR As System.IO.StreamReader
         Dim sW As System.IO.StreamWriter
-        Dim strCurrentSetction As String = ""
+        Dim strCurrentSection As String = ""
         Dim lngSectionPos As Integer = -1
         Dim KeyUpdated As Boolean = False
 
@@ -308,7 +308,7 @@ Public Class FileIO
 
                     If IsNothing(strData) Then Exit Do
 
-                    If strCurrentSetction = Section Then
+                    If strCurrentSection = Section Then
                         ' Key matching ignores case and leading blanks and accepts "Key =" or
                         ' "Key=". Every matching line inside the section is rewritten, using
                         ' the caller's spelling of Key. Lines with the same key in other
@@ -328,15 +328,15 @@ Public Class FileIO
                     ' changes from the next line on.
                     If (strData.Trim.StartsWith("[") And strData.Trim.EndsWith("]")) Then
                         If strData.Trim.ToUpper = "[" & Section.ToUpper & "]" Then
-                            strCurrentSetction = Section
-                            ' Count is taken after the header line was already added at 277,
+                            strCurrentSection = Section
+                            ' Count is taken after the header line was already added above,
                             ' so it is the index just below the header. If the header is the
                             ' third stored line, Count is 3 and Insert(3, ...) puts a new key
                             ' directly under it. When a section header occurs more than once,
                             ' this ends up pointing at the last one.
                             lngSectionPos = alFile.Count
                         Else
-                            strCurrentSetction = ""
+                            strCurrentSection = ""
                         End If
                     End If
                 Loop
@@ -478,7 +478,7 @@ Public Class FileIO
                             Datentyp = DefaultValue.GetType.ToString
 
                             If Datentyp = "System.String" Then
-                                INIRead = CStr(ret)
+                                INIRead = ret
                             ElseIf Datentyp = "System.Double" Then
                                 ' CDbl parses with the current culture, as CStr in INIWrite
                                 ' formats with it. A value like 1.5 therefore reads back
@@ -539,7 +539,7 @@ Public Class FileIO
         Dim strData As String
         Dim sR As System.IO.StreamReader
         Dim sW As System.IO.StreamWriter
-        Dim strCurrentSetction As String = ""
+        Dim strCurrentSection As String = ""
 
         Try
             If (System.IO.File.Exists(File)) Then
@@ -567,13 +567,13 @@ Public Class FileIO
                     ' Headers are compared in upper case, so section names match regardless of
                     ' case.
                     If (strData.Trim.ToUpper.StartsWith("[") And strData.Trim.ToUpper.EndsWith("]")) Then
-                        strCurrentSetction = strData.Trim.ToUpper
+                        strCurrentSection = strData.Trim.ToUpper
                     End If
 
                     ' With an empty Key, no line of the matching section is kept. The header
-                    ' is counted as part of the section at 483, so the whole section
+                    ' is counted as part of the section by the test above, so the whole section
                     ' disappears up to the next header.
-                    If strCurrentSetction = "[" & Section.ToUpper & "]" Then
+                    If strCurrentSection = "[" & Section.ToUpper & "]" Then
                         If Key <> "" Then
                             ' With a Key, every other line of the section, the header
                             ' included, is kept.
