@@ -67,7 +67,6 @@ Public Class Database
         Try
             Dim DBCommand As System.Data.IDbCommand = Nothing
             Dim DBDataAdapter As System.Data.IDataAdapter = Nothing
-            Dim dbParameter As System.Data.IDataParameter = Nothing
             Dim DBDataSet As DataSet = Nothing
             Dim DBCheckTable As DataTable = Nothing
 
@@ -77,7 +76,6 @@ Public Class Database
                 WriteDebug("DBTableCheck: OleDbConnection")
                 DBCommand = New OleDbCommand
                 DBDataAdapter = New OleDbDataAdapter
-                dbParameter = New OleDbParameter
                 If DBConnection.ConnectionString.IndexOf("DB2") > 0 Then
                     ConnectionType = EnumConnectionType.DB2
                 End If
@@ -85,18 +83,15 @@ Public Class Database
                 WriteDebug("DBTableCheck: OracleConnection")
                 DBCommand = New OracleCommand
                 DBDataAdapter = New OracleDataAdapter
-                dbParameter = New OracleParameter
                 ConnectionType = EnumConnectionType.Oracle
             ElseIf TypeOf DBConnection Is SAConnection Then
                 WriteDebug("DBTableCheck: SAConnection")
                 DBCommand = New SACommand
                 DBDataAdapter = New SADataAdapter
-                dbParameter = New SAParameter
             ElseIf TypeOf DBConnection Is OdbcConnection Then
                 WriteDebug("DBTableCheck: OdbcConnection")
                 DBCommand = New OdbcCommand
                 DBDataAdapter = New OdbcDataAdapter
-                dbParameter = New OdbcParameter
                 ConnectionType = EnumConnectionType.MySQL
             End If
 
@@ -131,7 +126,6 @@ Public Class Database
                 If DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
                 If Not DBCommand Is Nothing Then DBCommand.Dispose()
                 DBDataAdapter = Nothing
-                dbParameter = Nothing
                 DBDataSet = Nothing
             End Try
         Catch ex As Exception
@@ -449,27 +443,22 @@ Public Class Database
 
     Shared Function DBRead(ByRef DBConnection As System.Data.IDbConnection, ByRef DBReader As System.Data.IDataReader, ByVal CommandString As String, Optional ByVal ParameterList As ArrayList = Nothing, Optional ByVal InsertBrackets As Boolean = False, Optional ByVal AutoCloseConnection As Boolean = True, Optional ByVal ConnectionType As EnumConnectionType = EnumConnectionType.None) As Boolean
         Dim DBCommand As System.Data.IDbCommand = Nothing
-        Dim dbParameter As System.Data.IDataParameter = Nothing
         If TypeOf DBConnection Is OleDbConnection Then
             WriteDebug("DBRead: OleDbConnection")
             DBCommand = New OleDbCommand
-            dbParameter = New OleDbParameter
             If DBConnection.ConnectionString.IndexOf("DB2") > 0 Then
                 ConnectionType = EnumConnectionType.DB2
             End If
         ElseIf TypeOf DBConnection Is OracleConnection Then
             WriteDebug("DBRead: OracleConnection")
             DBCommand = New OracleCommand
-            dbParameter = New OracleParameter
             ConnectionType = EnumConnectionType.Oracle
         ElseIf TypeOf DBConnection Is SAConnection Then
             WriteDebug("DBRead: SAConnection")
             DBCommand = New SACommand
-            dbParameter = New SAParameter
         ElseIf TypeOf DBConnection Is OdbcConnection Then
             WriteDebug("DBRead: OdbcConnection")
             DBCommand = New OdbcCommand
-            dbParameter = New OdbcParameter
             ConnectionType = EnumConnectionType.MySQL
         End If
 
@@ -513,20 +502,17 @@ Public Class Database
         Finally
             If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
-            dbParameter = Nothing
         End Try
     End Function
 
     Shared Function DBRead(ByRef DBConnection As System.Data.IDbConnection, ByRef DBTable As DataTable, ByVal CommandString As String, Optional ByVal ParameterList As ArrayList = Nothing, Optional ByVal InsertBrackets As Boolean = False, Optional ByVal AutoCloseConnection As Boolean = True, Optional ByVal ConnectionType As EnumConnectionType = EnumConnectionType.None) As Boolean
         Dim DBCommand As System.Data.IDbCommand = Nothing
         Dim DBDataAdapter As System.Data.IDataAdapter = Nothing
-        Dim dbParameter As System.Data.IDataParameter = Nothing
         Dim DBDataSet As DataSet = Nothing
         If TypeOf DBConnection Is OleDbConnection Then
             WriteDebug("DBRead: OleDbConnection")
             DBCommand = New OleDbCommand
             DBDataAdapter = New OleDbDataAdapter
-            dbParameter = New OleDbParameter
             If DBConnection.ConnectionString.IndexOf("DB2") > 0 Then
                 ConnectionType = EnumConnectionType.DB2
             End If
@@ -534,18 +520,15 @@ Public Class Database
             WriteDebug("DBRead: OracleConnection")
             DBCommand = New OracleCommand
             DBDataAdapter = New OracleDataAdapter
-            dbParameter = New OracleParameter
             ConnectionType = EnumConnectionType.Oracle
         ElseIf TypeOf DBConnection Is SAConnection Then
             WriteDebug("DBRead: SAConnection")
             DBCommand = New SACommand
             DBDataAdapter = New SADataAdapter
-            dbParameter = New SAParameter
         ElseIf TypeOf DBConnection Is OdbcConnection Then
             WriteDebug("DBRead: OdbcConnection")
             DBCommand = New OdbcCommand
             DBDataAdapter = New OdbcDataAdapter
-            dbParameter = New OdbcParameter
             ConnectionType = EnumConnectionType.MySQL
         End If
 
@@ -596,7 +579,6 @@ Public Class Database
             If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
             DBDataAdapter = Nothing
-            dbParameter = Nothing
             DBDataSet = Nothing
         End Try
     End Function
@@ -607,25 +589,20 @@ Public Class Database
 
     Shared Function DBExecute(ByRef DBConnection As System.Data.IDbConnection, ByVal CommandString As String, Optional ByVal ParameterList As ArrayList = Nothing, Optional ByVal InsertBrackets As Boolean = False, Optional ByVal AutoCloseConnection As Boolean = True, Optional ByVal ConnectionType As EnumConnectionType = EnumConnectionType.None, Optional ByVal ConstraintList As ArrayList = Nothing) As Integer
         Dim DBCommand As System.Data.IDbCommand = Nothing
-        Dim dbParameter As System.Data.IDataParameter = Nothing
 
         Try
             If TypeOf DBConnection Is OleDbConnection Then
                 WriteDebug("DBExecute: OleDbConnection")
                 DBCommand = New OleDbCommand
-                dbParameter = New OleDbParameter
             ElseIf TypeOf DBConnection Is OracleConnection Then
                 WriteDebug("DBExecute: OracleConnection")
                 DBCommand = New OracleCommand
-                dbParameter = New OracleParameter
             ElseIf TypeOf DBConnection Is SAConnection Then
                 WriteDebug("DBExecute: SAConnection")
                 DBCommand = New SACommand
-                dbParameter = New SAParameter
             ElseIf TypeOf DBConnection Is OdbcConnection Then
                 WriteDebug("DBExecute: OdbcConnection")
                 DBCommand = New OdbcCommand
-                dbParameter = New OdbcParameter
             Else
                 WriteDebug("DBExecute: Unknown")
                 Return -1
@@ -670,7 +647,6 @@ Public Class Database
             End If
             If Not DBCommand Is Nothing Then DBCommand.Parameters.Clear()
             If Not DBCommand Is Nothing Then DBCommand.Dispose()
-            dbParameter = Nothing
         End Try
     End Function
 
@@ -698,21 +674,21 @@ Public Class Database
             If ColumnTable.Rows.Count > 0 Then
                 ColumnsCheck = DBColumns(DBConnection, TableSource)
 
-                For iColumn As Integer = 0 To ColumnTable.Rows.Count - 1
+                For iRow As Integer = 0 To ColumnTable.Rows.Count - 1
 
                     DBInsertList.Clear()
 
-                    For Val As Integer = 0 To ColumnsCheck.Rows.Count - 1
+                    For iColumn As Integer = 0 To ColumnsCheck.Rows.Count - 1
 
-                        If ColumnTable.Columns(ColumnsCheck.Rows(Val).Item(0)) Is Nothing OrElse ColumnTable.Columns(NINS(ColumnsCheck.Rows(Val).Item((0)))).AutoIncrement Then
+                        If ColumnTable.Columns(ColumnsCheck.Rows(iColumn).Item(0)) Is Nothing OrElse ColumnTable.Columns(NINS(ColumnsCheck.Rows(iColumn).Item(0))).AutoIncrement Then
                             'Spalte nicht in Ursprungstabelle oder AutoIncrement-Feld
                         Else
-                            Dim DBType As OleDb.OleDbType = NINI(ColumnsCheck.Rows(Val).Item(3))
+                            Dim DBType As OleDb.OleDbType = NINI(ColumnsCheck.Rows(iColumn).Item(3))
                             Select Case DBType
                                 Case OleDbType.VarChar
-                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iColumn).Item(ColumnsCheck.Rows(Val).Item(0)), ColumnsCheck.Rows(Val).Item(0), DBType, NINI(ColumnsCheck.Rows(Val).Item(5)))
+                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iRow).Item(ColumnsCheck.Rows(iColumn).Item(0)), ColumnsCheck.Rows(iColumn).Item(0), DBType, NINI(ColumnsCheck.Rows(iColumn).Item(5)))
                                 Case Else
-                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iColumn).Item(ColumnsCheck.Rows(Val).Item(0)), ColumnsCheck.Rows(Val).Item(0), DBType, 0)
+                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iRow).Item(ColumnsCheck.Rows(iColumn).Item(0)), ColumnsCheck.Rows(iColumn).Item(0), DBType, 0)
                             End Select
                         End If
                     Next
@@ -771,22 +747,22 @@ Public Class Database
             If ColumnTable.Rows.Count > 0 Then
                 ColumnsCheck = DBColumns(DBConnection, TableSource)
 
-                For iColumn As Integer = 0 To ColumnTable.Rows.Count - 1
+                For iRow As Integer = 0 To ColumnTable.Rows.Count - 1
 
                     DBInsertList.Clear()
 
-                    For Val As Integer = 0 To ColumnsCheck.Rows.Count - 1
+                    For iColumn As Integer = 0 To ColumnsCheck.Rows.Count - 1
 
-                        If ColumnTable.Columns(ColumnsCheck.Rows(Val).Item(0)) Is Nothing OrElse ColumnTable.Columns(NINS(ColumnsCheck.Rows(Val).Item((0)))).AutoIncrement Then
+                        If ColumnTable.Columns(ColumnsCheck.Rows(iColumn).Item(0)) Is Nothing OrElse ColumnTable.Columns(NINS(ColumnsCheck.Rows(iColumn).Item(0))).AutoIncrement Then
                             'Spalte nicht in Ursprungstabelle oder AutoIncrement-Feld
 
                         Else
-                            Dim DBType As OleDb.OleDbType = NINI(ColumnsCheck.Rows(Val).Item(3))
+                            Dim DBType As OleDb.OleDbType = NINI(ColumnsCheck.Rows(iColumn).Item(3))
                             Select Case DBType
                                 Case OleDbType.VarChar
-                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iColumn).Item(ColumnsCheck.Rows(Val).Item(0)), ColumnsCheck.Rows(Val).Item(0), DBType, NINI(ColumnsCheck.Rows(Val).Item(5)))
+                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iRow).Item(ColumnsCheck.Rows(iColumn).Item(0)), ColumnsCheck.Rows(iColumn).Item(0), DBType, NINI(ColumnsCheck.Rows(iColumn).Item(5)))
                                 Case Else
-                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iColumn).Item(ColumnsCheck.Rows(Val).Item(0)), ColumnsCheck.Rows(Val).Item(0), DBType, 0)
+                                    DBParameterAdd(DBConnection, DBInsertList, ColumnTable.Rows(iRow).Item(ColumnsCheck.Rows(iColumn).Item(0)), ColumnsCheck.Rows(iColumn).Item(0), DBType, 0)
                             End Select
                         End If
                     Next
@@ -1492,7 +1468,7 @@ Public Class Database
 
 #End Region
 
-#Region "Dates"
+#Region "DBSColumns / DBSTables"
     Public Shared Function DBSColumns(ByVal TableName As String) As DataTable
         Return DBColumns(DB, TableName)
     End Function
