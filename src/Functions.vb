@@ -242,17 +242,17 @@ Public Class Functions
 
             ' Variables needed
             Dim StringArray() As String = Text.Replace(vbLf, vbCr).Split(CType(vbCr, Char)) ' convert to string array, line feeds taken as line ends
-            Dim Convertion As New List(Of Byte) ' the converted array value
+            Dim Conversion As New List(Of Byte) ' the converted array value
             For CountCharacters As Long = 0 To StringArray.Length - 1
                 If StringArray(CountCharacters).Trim.Length > 0 Then ' without empty bytes
                     ' CByte throws for text that is not a number or lies outside 0..255. The whole
                     ' call then returns Nothing, not the bytes read so far.
-                    Convertion.Add(CByte(StringArray(CountCharacters)))
+                    Conversion.Add(CByte(StringArray(CountCharacters)))
                 End If
             Next
 
             ' values to the array converted
-            Return Convertion.ToArray()
+            Return Conversion.ToArray()
         Catch ex As Exception
             FileIO.WriteErrorLog(ex, Nothing, True, "ERROR.LOG", False)
             Return Nothing
@@ -565,7 +565,6 @@ Public Class Functions
 
             Dim Pos As Integer = 0
             Dim Count As Integer = 0
-            Dim OldText As String = Text
 
             ' Scans from the last possible start down to 0 and counts overlapping matches;
             ' positions are zero-based. Example: "a.b.c" with "." and Anzahl 2 finds matches at 3,
@@ -675,22 +674,22 @@ Public Class Functions
 
                     Select Case Zeichen
                         Case "A" To "Z", "a" To "z", "0" To "9"
-                            Neu += CStr(Text.Substring(I, 1))
+                            Neu += Text.Substring(I, 1)
 
                         Case "_", "-", " ", "ö", "ü", "ä", "Ö", "Ü", "Ä", "ß"
-                            Neu += CStr(Text.Substring(I, 1))
+                            Neu += Text.Substring(I, 1)
 
                         ' A point or bracket that is not allowed is handled like any other unknown
                         ' character.
                         Case "."
                             If AllowPoints = True Then
-                                Neu += CStr(Text.Substring(I, 1))
+                                Neu += Text.Substring(I, 1)
                             Else
                                 If UnknownCharToSpace = True Then Neu += " "
                             End If
                         Case "(", ")"
                             If AllowBrackets = True Then
-                                Neu += CStr(Text.Substring(I, 1))
+                                Neu += Text.Substring(I, 1)
                             Else
                                 If UnknownCharToSpace = True Then Neu += " "
                             End If
