@@ -120,13 +120,13 @@ Public Class FileIOTests
     <Fact>
     Public Sub ConfigFilesPerUserAndShared()
         Dim Own As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "U4Test")
-        Dim Shared_ As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "U4Test")
+        Dim Common As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "U4Test")
         Try
             Assert.Equal("d", FileIO.ConfigRead("U4Test", "Main", "Key", "d"))
             Assert.True(FileIO.ConfigWrite("U4Test", "Main", "Key", "privat"))
             Assert.True(FileIO.ConfigWrite("U4Test", "Main", "Key", "gemeinsam", False, , , True))
             Assert.Equal({"[Main]", "Key = privat"}, Lines(Path.Combine(Own, "Config.Dat")))
-            Assert.Equal({"[Main]", "Key = Z2VtZWluc2Ft"}, Lines(Path.Combine(Shared_, "Config.Dat")))
+            Assert.Equal({"[Main]", "Key = Z2VtZWluc2Ft"}, Lines(Path.Combine(Common, "Config.Dat")))
             Assert.Equal("privat", FileIO.ConfigRead("U4Test", "Main", "Key"))
             Assert.Equal("gemeinsam", FileIO.ConfigRead("U4Test", "Main", "Key", "", False, , , True))
             Assert.True(FileIO.ConfigWrite("U4Test", "Main", "Zahl", 5, , , , True))
@@ -140,7 +140,7 @@ Public Class FileIOTests
             Assert.True(IO.File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), Product, "Config.Dat")))
         Finally
             Directory.Delete(Own, True)
-            Directory.Delete(Shared_, True)
+            Directory.Delete(Common, True)
         End Try
     End Sub
 
