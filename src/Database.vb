@@ -559,7 +559,6 @@ Public Class Database
             DBDataSet = New DataSet
             DBDataAdapter.Fill(DBDataSet)
             DBTable = DBDataSet.Tables(0)
-            If AutoCloseConnection AndAlso DBConnection.State <> ConnectionState.Closed Then DBConnection.Close()
 
             WriteDebug("DBRead: DBTable")
 

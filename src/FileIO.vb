@@ -1014,14 +1014,10 @@ Public Class FileIO
             ' A missing file returns DefaultValue as is, without decoding and without creating
             ' a folder.
             If System.IO.File.Exists(strConfigFile) Then
-                If Decrypt Then
-                    ' INIRead decodes the stored value before converting it to the type of
-                    ' DefaultValue, and returns a missing key's DefaultValue as is; this
-                    ' reverses the single encoding done in ConfigWrite.
-                    Return INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding, True)
-                Else
-                    Return INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding)
-                End If
+                ' With Decrypt, INIRead decodes the stored value before converting it to the
+                ' type of DefaultValue, and returns a missing key's DefaultValue as is; this
+                ' reverses the single encoding done in ConfigWrite.
+                Return INIRead(strConfigFile, Section, Key, DefaultValue, Encoding, AutoDetectEncoding, Decrypt)
             Else
                 Return DefaultValue
             End If
